@@ -150,32 +150,29 @@ Module PilBox
     End Function
 
     Sub Seek(ByVal n As Integer)
+        If OnMedium(n) Then current = n
+    End Sub
+
+    ' True when record n is on the medium; else the error (no disc, past the end) goes into the status.
+    Function OnMedium(ByVal n As Integer) As Boolean
         If medium Is Nothing Then
             status = NODISC
         ElseIf n >= records Then
             status = BADRECORD
         Else
-            current = n
             status = 0
         End If
-    End Sub
+        Return status = 0
+    End Function
 
     ' Reads the current record into the buffer and makes the next one current; False, with the
     ' error in the status, without a disc or past the last record.
     Function ReadRecord() As Boolean
-        If medium Is Nothing Then
-            status = NODISC
-            Return False
-        End If
-        If current >= records Then
-            status = BADRECORD
-            Return False
-        End If
+        If Not OnMedium(current) Then Return False
         medium.Seek(current * 256, IO.SeekOrigin.Begin)
         medium.Read(buffer, 0, 256)
         current += 1
         bufpos = 0
-        status = 0
         Return True
     End Function
 
