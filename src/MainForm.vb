@@ -805,8 +805,9 @@ TransmitError:
         Dim sframe As String
 
         ' A negative frame is an error code from an earlier call; it is returned as is and nothing
-        ' is sent.
+        ' is sent. Nor is anything sent once Stop, pumped by DoEvents, has closed the port.
         If frame < 0 Then Return (frame)
+        If Not SerialPort1.IsOpen Then Return (-1)
         If False Then
             ' 8 bits transfert
             h = ((frame >> 6) And &H1F) Or &H20
@@ -897,9 +898,9 @@ TransmitError:
             ' Timer1 is a Windows Forms timer, so its Tick only runs while messages are pumped
             ' here. Without DoEvents, frame_timeout would never become True and the loop would not
             ' end when no reply comes. DoEvents also lets the Break button be clicked during a
-            ' transfer.
+            ' transfer, and Stop, which closes the port and ends the wait with no reply.
             My.Application.DoEvents()
-        Loop While Not (frame_timeout Or (frame >= 0))
+        Loop While Not (frame_timeout Or (frame >= 0) Or Not SerialPort1.IsOpen)
         Timer1.Enabled = False
 
         ' return the frame

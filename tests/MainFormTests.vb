@@ -133,7 +133,7 @@ Public Class MainFormTests
     <Fact>
     Public Sub StartAndStop()
         CType(Ctl("CheckBox_scope"), CheckBox).Checked = True
-        StartBox(Medium(4))
+        StartBox(Medium(400))
         Assert.True(Ctl("ButtonStop").Enabled)
         Assert.True(Ctl("GroupBox_Ctrl").Enabled)
         Assert.False(Ctl("ButtonStart").Enabled)
@@ -146,6 +146,21 @@ Public Class MainFormTests
         ' the port was closed, so Start opens it again
         Click("ButtonStart")
         Assert.True(Ctl("ButtonStop").Enabled)
+
+        ' Stop during Make image ends the transfer through its error path
+        Dim file As String = image + ".lif"
+        Dim t As New Timer() With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               If Ctl("TextBox_display").Text.Contains("Creating") Then
+                                   t.Stop()
+                                   Click("ButtonStop")
+                               End If
+                           End Sub
+        t.Start()
+        MakeImage(file)
+        Assert.InRange(New IO.FileInfo(file).Length, 256, 399 * 256)
+        Assert.Contains("Read Error", Ctl("TextBox_display").Text)
+        IO.File.Delete(file)
     End Sub
 
     <Fact>
