@@ -101,6 +101,19 @@ Public Class MainFormTests
         Click("Button_mkimage")
     End Sub
 
+    ' Presses Make image and, once the copy has begun, the named button.
+    Private Sub MakeImageAndClick(ByVal file As String, ByVal name As String)
+        Dim t As New Timer() With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               If Ctl("TextBox_display").Text.Contains("Creating") Then
+                                   t.Stop()
+                                   Click(name)
+                               End If
+                           End Sub
+        t.Start()
+        MakeImage(file)
+    End Sub
+
     <Fact>
     Public Sub WindowOpens()
         Assert.Equal("ILvlif", form.Text)
@@ -149,15 +162,7 @@ Public Class MainFormTests
 
         ' Stop during Make image ends the transfer through its error path
         Dim file As String = image + ".lif"
-        Dim t As New Timer() With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               If Ctl("TextBox_display").Text.Contains("Creating") Then
-                                   t.Stop()
-                                   Click("ButtonStop")
-                               End If
-                           End Sub
-        t.Start()
-        MakeImage(file)
+        MakeImageAndClick(file, "ButtonStop")
         Assert.InRange(New IO.FileInfo(file).Length, 256, 399 * 256)
         Assert.Contains("Read Error", Ctl("TextBox_display").Text)
         IO.File.Delete(file)
@@ -197,11 +202,8 @@ Public Class MainFormTests
     <Fact>
     Public Sub BreakStopsMakeImage()
         Dim file As String = image + ".lif"
-        Dim t As New Timer() With {.Interval = 200}
         StartBox(Medium(400))
-        AddHandler t.Tick, Sub() Click("Button_break")
-        AddHandler Ctl("Button_mkimage").EnabledChanged, Sub() t.Enabled = Not Ctl("Button_mkimage").Enabled
-        MakeImage(file)
+        MakeImageAndClick(file, "Button_break")
         Assert.InRange(New IO.FileInfo(file).Length, 256, 399 * 256)
         Assert.DoesNotContain("Read Error", Ctl("TextBox_display").Text)
         IO.File.Delete(file)
