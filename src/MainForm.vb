@@ -687,7 +687,7 @@ TransmitError:
 
     ' send character string 
     Private Sub SendData(ByVal addr As Integer, ByVal s As String)
-        Dim i As Integer, l As Integer
+        Dim i As Integer
 
         If StartTrans() < 0 Then GoTo TransmitError
         SendFrame(LAD + addr)
@@ -703,7 +703,7 @@ TransmitError:
 
     ' get character string of unknown length
     Private Sub GetData(ByVal addr As Integer, ByVal sot As Integer, ByRef s As String)
-        Dim i As Integer, a As Integer, c As Integer
+        Dim a As Integer, c As Integer
         Dim tailres As Boolean
 
         Dim bytecount As Integer
@@ -786,8 +786,6 @@ TransmitError:
 
     ' send a frame and receive binary byte
     Private Function InitPILBox(ByVal cmd As Integer) As Integer
-        Dim frame As Integer
-
         ' Cleared so cmd goes out with both bytes. Success requires the exact frame back.
         lasth = 0
 
@@ -800,7 +798,7 @@ TransmitError:
     ' send a frame encoded in binary half bytes and receive a frame codded in two 7 bit bytes
     Private Function SendFrame(ByVal frame As Integer) As Integer
         Dim buf(2) As Byte
-        Dim chmsb As Byte, chlsb As Byte
+        Dim chmsb As Byte
         Dim h As Integer, l As Integer, s As Integer
         Dim sframe As String
 
