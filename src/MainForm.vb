@@ -470,7 +470,7 @@ Public Class MainForm
     End Sub
 
     Public Function DisplayCatalog(ByVal record() As Byte) As Boolean
-        Dim i As Integer, j As Integer, n As Integer, c As Integer, lab As String, l As String, ty As String
+        Dim i As Integer, n As Integer, c As Integer, lab As String, l As String, ty As String
 
         ' Entry layout: bytes 0-9 hold the name, 10-11 the type, 18-19 the length in 256-byte
         ' sectors and 20-25 the BCD date.
@@ -521,8 +521,7 @@ Public Class MainForm
         ' display catalog entry
         DisplayStr(lab + " ")
 
-        j = i
-        Select Case j
+        Select Case i
             Case &H0
                 DisplayStr("(NUL)")
             Case &H1
@@ -800,7 +799,6 @@ TransmitError:
         Dim buf(2) As Byte
         Dim chmsb As Byte
         Dim h As Integer, l As Integer, s As Integer
-        Dim sframe As String
 
         ' A negative frame is an error code from an earlier call; it is returned as is and nothing
         ' is sent. Nor is anything sent once Stop, pumped by DoEvents, has closed the port.
@@ -838,8 +836,7 @@ TransmitError:
         SerialPort1.Write(buf, 1, s)
 
         ' display command mnemomic
-        sframe = ilscope.ILMnemo(frame)
-        DisplayMnemo(sframe)
+        DisplayMnemo(ilscope.ILMnemo(frame))
 
         ' set timeout depending on the nature of the frame
         If frame < &H400 Then
