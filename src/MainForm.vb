@@ -420,7 +420,7 @@ Public Class MainForm
 
         ' The label is bytes 2-7; a zero first byte means no label.
         If buf(2) <> 0 Then
-            lab = CStr(Chr(buf(2))) + CStr(Chr(buf(3))) + CStr(Chr(buf(4))) + CStr(Chr(buf(5))) + CStr(Chr(buf(6))) + CStr(Chr(buf(7)))
+            lab = Chr(buf(2)) + Chr(buf(3)) + Chr(buf(4)) + Chr(buf(5)) + Chr(buf(6)) + Chr(buf(7))
         Else
             lab = ""
         End If
@@ -454,17 +454,17 @@ Public Class MainForm
             DisplayStr("Sectors/track : " + CStr(i) + CRLF)
 
             i = buf(36)
-            d = CStr(Chr(&H30 + (i >> 4))) + CStr(Chr(&H30 + (i And &HF))) + "/"
+            d = Chr(&H30 + (i >> 4)) + Chr(&H30 + (i And &HF)) + "/"
             i = buf(37)
-            d = d + CStr(Chr(&H30 + (i >> 4))) + CStr(Chr(&H30 + (i And &HF))) + "/"
+            d = d + Chr(&H30 + (i >> 4)) + Chr(&H30 + (i And &HF)) + "/"
             i = buf(38)
-            d = d + CStr(Chr(&H30 + (i >> 4))) + CStr(Chr(&H30 + (i And &HF))) + " "
+            d = d + Chr(&H30 + (i >> 4)) + Chr(&H30 + (i And &HF)) + " "
             i = buf(39)
-            d = d + CStr(Chr(&H30 + (i >> 4))) + CStr(Chr(&H30 + (i And &HF))) + ":"
+            d = d + Chr(&H30 + (i >> 4)) + Chr(&H30 + (i And &HF)) + ":"
             i = buf(40)
-            d = d + CStr(Chr(&H30 + (i >> 4))) + CStr(Chr(&H30 + (i And &HF))) + ":"
+            d = d + Chr(&H30 + (i >> 4)) + Chr(&H30 + (i And &HF)) + ":"
             i = buf(41)
-            d = d + CStr(Chr(&H30 + (i >> 4))) + CStr(Chr(&H30 + (i And &HF)))
+            d = d + Chr(&H30 + (i >> 4)) + Chr(&H30 + (i And &HF))
             DisplayStr("Initialized on : " + d + CRLF)
         End If
     End Sub
@@ -474,8 +474,8 @@ Public Class MainForm
 
         ' Entry layout: bytes 0-9 hold the name, 10-11 the type, 18-19 the length in 256-byte
         ' sectors and 20-25 the BCD date.
-        lab = CStr(Chr(record(0))) + CStr(Chr(record(1))) + CStr(Chr(record(2))) + CStr(Chr(record(3))) + CStr(Chr(record(4)))
-        lab = lab + CStr(Chr(record(5))) + CStr(Chr(record(6))) + CStr(Chr(record(7))) + CStr(Chr(record(8))) + CStr(Chr(record(9)))
+        lab = Chr(record(0)) + Chr(record(1)) + Chr(record(2)) + Chr(record(3)) + Chr(record(4))
+        lab = lab + Chr(record(5)) + Chr(record(6)) + Chr(record(7)) + Chr(record(8)) + Chr(record(9))
         i = record(10)
         i = (i << 8) + record(11)
 
@@ -506,17 +506,17 @@ Public Class MainForm
         ' catalog date information
         c = record(20)
         ' Each BCD byte gives two digits by adding &H30 to each nibble, so &H25 shows "25".
-        ty = CStr(Chr(&H30 + (c >> 4))) + CStr(Chr(&H30 + (c And &HF))) + "/"
+        ty = Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + "/"
         c = record(21)
-        ty = ty + CStr(Chr(&H30 + (c >> 4))) + CStr(Chr(&H30 + (c And &HF))) + "/"
+        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + "/"
         c = record(22)
-        ty = ty + CStr(Chr(&H30 + (c >> 4))) + CStr(Chr(&H30 + (c And &HF))) + " "
+        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + " "
         c = record(23)
-        ty = ty + CStr(Chr(&H30 + (c >> 4))) + CStr(Chr(&H30 + (c And &HF))) + ":"
+        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + ":"
         c = record(24)
-        ty = ty + CStr(Chr(&H30 + (c >> 4))) + CStr(Chr(&H30 + (c And &HF))) + ":"
+        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + ":"
         c = record(25)
-        ty = ty + CStr(Chr(&H30 + (c >> 4))) + CStr(Chr(&H30 + (c And &HF)))
+        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF))
 
         ' display catalog entry
         DisplayStr(lab + " ")
