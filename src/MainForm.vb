@@ -624,7 +624,7 @@ Public Class MainForm
         ' learn the result.
         StartTrans()
         SendFrame(LAD + addr)
-        SendFrame(&H4A4)
+        SendFrame(DDL + 4)
         ' The record number goes out as two data frames, high byte first.
         SendFrame(n >> 8)
         SendFrame(n And &HFF)
@@ -634,7 +634,7 @@ Public Class MainForm
     Public Function ReadRecord(ByVal addr As Integer) As Integer
         StartTrans()
         SendFrame(TAD + addr)
-        SendFrame(&H4C2)
+        SendFrame(DDT + 2)
         EndTrans()
     End Function
 
@@ -648,7 +648,7 @@ Public Class MainForm
         lasth = 0
         If SendFrame(IFC) <> IFC Then
         ElseIf SendFrame(AAU) <> AAU Then
-        ElseIf SendFrame(&H581) < 0 Then
+        ElseIf SendFrame(AAD + 1) < 0 Then
         Else
             Return (0)
         End If
