@@ -470,7 +470,7 @@ Public Class MainForm
     End Sub
 
     Public Function DisplayCatalog(ByVal record() As Byte) As Boolean
-        Dim i As Integer, n As Integer, c As Integer, lab As String, l As String, ty As String
+        Dim i As Integer, n As Integer, c As Integer, lab As String, l As String, d As String
 
         ' Entry layout: bytes 0-9 hold the name, 10-11 the type, 18-19 the length in 256-byte
         ' sectors and 20-25 the BCD date.
@@ -506,17 +506,17 @@ Public Class MainForm
         ' catalog date information
         c = record(20)
         ' Each BCD byte gives two digits by adding &H30 to each nibble, so &H25 shows "25".
-        ty = Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + "/"
+        d = Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + "/"
         c = record(21)
-        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + "/"
+        d = d + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + "/"
         c = record(22)
-        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + " "
+        d = d + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + " "
         c = record(23)
-        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + ":"
+        d = d + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + ":"
         c = record(24)
-        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + ":"
+        d = d + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF)) + ":"
         c = record(25)
-        ty = ty + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF))
+        d = d + Chr(&H30 + (c >> 4)) + Chr(&H30 + (c And &HF))
 
         ' display catalog entry
         DisplayStr(lab + " ")
@@ -588,7 +588,7 @@ Public Class MainForm
                 DisplayStr(CStr(i))
         End Select
         DisplayStr("  " + l)
-        DisplayStr("  " + ty + CRLF)
+        DisplayStr("  " + d + CRLF)
         Return (False)
     End Function
 
